@@ -12,12 +12,15 @@ Public Class JobTests
 
     Private ReadOnly WorkDir As String = Directory.CreateTempSubdirectory("FileSizeCheck").FullName
 
+    Public Sub New()
+        For Each strFile In Directory.GetFiles(ExeDir)
+            File.Copy(strFile, Path.Combine(WorkDir, Path.GetFileName(strFile)))
+        Next
+    End Sub
+
     ''' <summary>Starts the program on an INI with these values, waits until it ends by itself,
     ''' and returns the messages of its log, without their timestamps.</summary>
     Private Function RunProgram(rename As String, checkFile As String, limitSize As Long) As String()
-        For Each strFile In Directory.GetFiles(ExeDir)
-            File.Copy(strFile, Path.Combine(WorkDir, Path.GetFileName(strFile)), True)
-        Next
         File.WriteAllText(Path.Combine(WorkDir, "FileSizeCheck.ini"),
             "[common]" & vbLf & "logfile=test.log" & vbLf & "rename=" & rename & vbLf & "title=容量監視" & vbLf &
             "[file]" & vbLf & "checkfile=" & checkFile & vbLf & "limitsize=" & limitSize & vbLf)
