@@ -40,19 +40,19 @@ Public Class frmMain
 
         'Iniファイル対応
         strPath = GetAppPath()
-        pstrIniFull = strPath & "\" & "FileSizeCheck.ini"
+        pstrIniFull = strPath & "\" & C_INI
         ' If the INI file is missing, the process ends at once. Nothing is logged because the log
         ' path is not known yet.
         If System.IO.File.Exists(pstrIniFull) = False Then
             'Iniファイルが存在しない場合
             strKeyData = "iniファイルがありません。作成してください。" & vbCrLf & pstrIniFull
-            MessageBox.Show(strKeyData, "ファイルサイズチェック", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show(strKeyData, C_PRGNAME, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End
         End If
 
         '----------------------------------------------------------------------
         'common
-        strSec = "common"
+        strSec = C_CMN
 
         strKey = "logfile"
         ' A missing key returns the empty default, and values longer than the 1024-character
@@ -73,7 +73,7 @@ Public Class frmMain
 
         '----------------------------------------------------------------------
         'file
-        strSec = "file"
+        strSec = C_FILE
 
         strKey = "checkfile"
         lngRet = GetPrivateProfileString(strSec, strKey, "", strBuffer, strBuffer.Capacity, pstrIniFull)
