@@ -202,34 +202,34 @@ Public Class frmMain
     '*********************************************************************
     Public Function Fnc_ChangeByte(ByVal lngSize As Long) As String
         Dim strResult As String = ""
-        Dim dblBase As Decimal
+        Dim decBase As Decimal
 
         ' Thresholds are powers of 1024. For example, 1572864 bytes gives "1.50MB" and 512 gives
         ' "512B".
         If lngSize >= 1024 ^ 4 Then
             '1TB以上の場合は変換
-            dblBase = lngSize / 1024 ^ 4
-            strResult = dblBase.ToString("0.00") & "TB"
+            decBase = lngSize / 1024 ^ 4
+            strResult = decBase.ToString("0.00") & "TB"
 
         ElseIf lngSize >= 1024 ^ 3 Then
             '1GB以上の場合は変換
-            dblBase = lngSize / 1024 ^ 3
-            strResult = dblBase.ToString("0.00") & "GB"
+            decBase = lngSize / 1024 ^ 3
+            strResult = decBase.ToString("0.00") & "GB"
 
         ElseIf lngSize >= 1024 ^ 2 Then
             '1MB以上の場合は変換
-            dblBase = lngSize / 1024 ^ 2
-            strResult = dblBase.ToString("0.00") & "MB"
+            decBase = lngSize / 1024 ^ 2
+            strResult = decBase.ToString("0.00") & "MB"
 
         ElseIf lngSize >= 1024 ^ 1 Then
             '1KB以上の場合は変換
-            dblBase = lngSize / 1024 ^ 1
-            strResult = dblBase.ToString("0.00") & "KB"
+            decBase = lngSize / 1024 ^ 1
+            strResult = decBase.ToString("0.00") & "KB"
 
         Else
             'KB以下
-            dblBase = lngSize
-            strResult = dblBase.ToString("0") & "B"
+            decBase = lngSize
+            strResult = decBase.ToString("0") & "B"
         End If
 
         Return strResult
